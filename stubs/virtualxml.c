@@ -18,7 +18,9 @@
 #include <openssl/rand.h>
 #include <openssl/x509.h>
 
-typedef const uint16_t *S;
+/* Mono hands each String of these Declare statements (VB marshals them as VBByRefStr) as UTF-8,
+   whatever their Unicode modifier; the strings handed back by GetValue are UTF-16. */
+typedef char *S;
 
 typedef struct attr { char *name, *value; struct attr *next; } attr;
 typedef struct node { char *name; int rank; attr *attrs; struct node *kids, *next; } node;
@@ -31,21 +33,19 @@ typedef struct { node *root; char *user; uint16_t *val[9]; } doc;
 #define FIELDS(...) const S a[] = {__VA_ARGS__}; static const char names[] = #__VA_ARGS__
 #define FILL(el, groups) fill(el, names, a, sizeof a / sizeof *a, groups)
 
-static char *utf8(S s)
+/* A copy of one argument. After the call Mono copies the buffer back into the caller's String,
+   reading as many bytes as that String has UTF-16 units: where those bytes would end inside a
+   character, which Mono cannot decode, the buffer is cut at the character's start. */
+static char *arg(S s)
 {
-    size_t n = 0;
-    while (s && s[n]) n++;
-    char *o = malloc(3 * n + 1), *q = o;
-    for (size_t i = 0; i < n; i++) {
-        uint32_t c = s[i];
-        if (c >= 0xD800 && c < 0xDC00 && i + 1 < n) c = 0x10000 + ((c - 0xD800) << 10) + (s[++i] - 0xDC00);
-        if (c < 0x80) *q++ = c;
-        else if (c < 0x800) { *q++ = 0xC0 | c >> 6; *q++ = 0x80 | (c & 63); }
-        else if (c < 0x10000) { *q++ = 0xE0 | c >> 12; *q++ = 0x80 | (c >> 6 & 63); *q++ = 0x80 | (c & 63); }
-        else { *q++ = 0xF0 | c >> 18; *q++ = 0x80 | (c >> 12 & 63); *q++ = 0x80 | (c >> 6 & 63); *q++ = 0x80 | (c & 63); }
-    }
-    *q = 0;
-    return o;
+    if (!s) return strdup("");
+    char *copy = strdup(s);
+    size_t units = 0, end;
+    for (const unsigned char *u = (const unsigned char *)s; *u; u++)
+        if ((*u & 0xC0) != 0x80) units += *u >= 0xF0 ? 2 : 1;
+    for (end = units; end && ((unsigned char)s[end] & 0xC0) == 0x80; end--) {}
+    memset(s + end, 0, units - end);
+    return copy;
 }
 
 static uint16_t *utf16(const char *s)
@@ -136,7 +136,7 @@ static node *fill(node *el, const char *names, const S *a, int n, const char *gr
             *start = 0;
             if (*groups) groups = token(token(groups, ":", next), " ", start);
         }
-        char *v = utf8(a[i]);
+        char *v = arg(a[i]);
         if (!*v) { free(v); continue; }
         if (!*group) { set(el, name, v); continue; }
         if (!g) g = child(el, group, rank, 1);
@@ -181,7 +181,7 @@ doc *VirtualXML_NewW(S szVersion)
     p->root = calloc(1, sizeof *p->root);
     p->root->name = strdup("cfdi:Comprobante");
     set(p->root, "xmlns:cfdi", strdup("http://www.sat.gob.mx/cfd/3"));
-    set(p->root, "Version", utf8(szVersion));
+    set(p->root, "Version", arg(szVersion));
     return p;
 }
 
@@ -189,7 +189,7 @@ void VirtualXML_SetVirtualPACInfoW(doc *p, S user, S servidor)
 {
     (void)servidor;
     free(p->user);
-    p->user = utf8(user);
+    p->user = arg(user);
 }
 
 void VirtualXML_FreeW(doc *p)
@@ -600,7 +600,7 @@ static int stamp(doc *p, const char *sello)
 
 int VirtualXML_ProcesaDocumentoW(doc *p, S csd, S key, S keypwd, S outfile)
 {
-    char *c = utf8(csd), *k = utf8(key), *pwd = utf8(keypwd), *out = utf8(outfile), *text, *sello, *xml;
+    char *c = arg(csd), *k = arg(key), *pwd = arg(keypwd), *out = arg(outfile), *text, *sello, *xml;
     size_t len;
     X509 *cert;
     EVP_PKEY *pkey;
@@ -626,10 +626,12 @@ int VirtualXML_ProcesaDocumentoW(doc *p, S csd, S key, S keypwd, S outfile)
         fputc('\n', f);
         fclose(f);
         FILE *o = fopen(out, "wb");
-        if (!o || fwrite(xml, 1, len, o) != len) rc = fail(p, 4, "Error al escribir", "No se pudo escribir el archivo de salida");
-        if (o && fclose(o) && !rc) rc = fail(p, 4, "Error al escribir", "No se pudo escribir el archivo de salida");
-        if (rc) remove(out);
-        else {
+        int written = o && fwrite(xml, 1, len, o) == len;
+        if (o && fclose(o)) written = 0;
+        if (!written) {
+            remove(out);
+            rc = fail(p, 4, "Error al escribir", "No se pudo escribir el archivo de salida");
+        } else {
             p->val[1] = utf16(xml);
             p->val[2] = utf16("");
             p->val[3] = utf16(get(p->root, "Certificado"));
@@ -699,7 +701,7 @@ static void free_ledger(record *r, int n)
    vigente CFDI, 2 vigente and free. cancel makes a vigente, unrelated record cancelled. */
 static int consult(S rfcEmisor, S rfcReceptor, S Total, const char *uuid, int cancel, const char **estado)
 {
-    char *e = utf8(rfcEmisor), *r = utf8(rfcReceptor), *t = utf8(Total);
+    char *e = arg(rfcEmisor), *r = arg(rfcReceptor), *t = arg(Total);
     record *l;
     int n = read_ledger(&l), code = -2, i = 0;
     while (i < n && strcmp(l[i].uuid, uuid)) i++;
@@ -724,7 +726,7 @@ static int consult(S rfcEmisor, S rfcReceptor, S Total, const char *uuid, int ca
 
 static int report(const char *op, S usuario, const char *uuid, int code, const char *estado, const char *message, S outResult, S outLog)
 {
-    char *res = utf8(outResult), *log = utf8(outLog), *user = utf8(usuario), t[20];
+    char *res = arg(outResult), *log = arg(outLog), *user = arg(usuario), t[20];
     FILE *f = fopen(res, "w");
     if (f) {
         fprintf(f, "[%s]\nCodigo=%d\nUUID=%s\nEstado=%s\nMensaje=%s\n", op, code, uuid, estado, message);
@@ -742,7 +744,7 @@ static int report(const char *op, S usuario, const char *uuid, int code, const c
 int VirtualXML_CancelaCFDIW(S usuario, S rfcEmisor, S rfcReceptor, S Total, S uuid, S csdFilePath, S keyFilePath, S keypwd, S outResult, S outLog, S reserved)
 {
     (void)reserved;
-    char *c = utf8(csdFilePath), *k = utf8(keyFilePath), *pwd = utf8(keypwd), *u = utf8(uuid);
+    char *c = arg(csdFilePath), *k = arg(keyFilePath), *pwd = arg(keypwd), *u = arg(uuid);
     const char *estado = "", *message[] = {"Error en el proceso: los datos no corresponden al CFDI", "CFDI no encontrado", "CFDI vigente no cancelable: lo relaciona un CFDI vigente", "CFDI cancelado"};
     X509 *cert;
     EVP_PKEY *key;
@@ -757,7 +759,7 @@ int VirtualXML_CancelaCFDIW(S usuario, S rfcEmisor, S rfcReceptor, S Total, S uu
 int VirtualXML_GetStatusCFDIW(S usuario, S rfcEmisor, S rfcReceptor, S Total, S uuid, S outResult, S outLog, S reserved)
 {
     (void)reserved;
-    char *u = utf8(uuid);
+    char *u = arg(uuid);
     const char *estado, *message[] = {"Error en el proceso: los datos no corresponden al CFDI", "CFDI no encontrado", "CFDI cancelado", "", "CFDI vigente no cancelable", "CFDI vigente cancelable"};
     int code = consult(rfcEmisor, rfcReceptor, Total, u, 0, &estado);
     code = report("GetStatusCFDI", usuario, u, code, estado, message[code + 3], outResult, outLog);
