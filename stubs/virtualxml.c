@@ -8,6 +8,7 @@
  * VIRTUALXML_PAC_DIR names the folder that holds pac.cer, pac.key and the ledger timbres.txt
  * (default: the working folder).
  */
+#define _GNU_SOURCE
 #include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -568,10 +569,7 @@ static int stamp(doc *p, const char *sello)
     for (int i = 0, j = 0; i < 16; i++) j += sprintf(uuid + j, "%s%02X", i == 4 || i == 6 || i == 8 || i == 10 ? "-" : "", r[i]);
     now(fecha);
     char *number = cert_number(cert), *cadena_sat;
-    size_t len;
-    FILE *f = open_memstream(&cadena_sat, &len);
-    fprintf(f, "||1.1|%s|%s|%s|%s|%s||", uuid, fecha, PAC_RFC, sello, number);
-    fclose(f);
+    asprintf(&cadena_sat, "||1.1|%s|%s|%s|%s|%s||", uuid, fecha, PAC_RFC, sello, number);
     node *tfd = complement(p, "tfd:TimbreFiscalDigital", "http://www.sat.gob.mx/TimbreFiscalDigital", "1.1");
     set(tfd, "UUID", strdup(uuid));
     set(tfd, "FechaTimbrado", strdup(fecha));
@@ -579,17 +577,16 @@ static int stamp(doc *p, const char *sello)
     set(tfd, "SelloCFD", strdup(sello));
     set(tfd, "NoCertificadoSAT", number);
     char *sello_sat = sign(key, cadena_sat);
-    set(tfd, "SelloSAT", strdup(sello_sat));
+    set(tfd, "SelloSAT", sello_sat);
     char *pac_cert = cert_base64(cert);
     p->val[6] = utf16(pac_cert);
     free(pac_cert);
     p->val[7] = utf16(sello_sat);
     p->val[8] = utf16(cadena_sat);
-    free(sello_sat);
     free(cadena_sat);
     X509_free(cert);
     EVP_PKEY_free(key);
-    f = fopen(pac_path(path, "timbres.txt"), "a");
+    FILE *f = fopen(pac_path(path, "timbres.txt"), "a");
     if (!f) return fail(p, 3, "Error de timbrado", "El servicio de timbrado no pudo registrar el CFDI");
     fprintf(f, "%s %s %s %s vigente", uuid, get(child(p->root, "Emisor", 2, 0), "Rfc"), get(child(p->root, "Receptor", 3, 0), "Rfc"), get(p->root, "Total"));
     related(f, p->root);
