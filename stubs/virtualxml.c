@@ -469,7 +469,8 @@ static char *sign(EVP_PKEY *key, const char *text)
     return b;
 }
 
-/* The certificate (DER X.509) and the private key (DER PKCS#8, encrypted with pwd). */
+/* The certificate (DER X.509) and the private key (DER PKCS#8, encrypted with pwd), which must be
+   the certificate's own. */
 static int load(const char *cer, const char *key, const char *pwd, X509 **x, EVP_PKEY **k)
 {
     BIO *b = BIO_new_file(cer, "rb");
@@ -478,7 +479,7 @@ static int load(const char *cer, const char *key, const char *pwd, X509 **x, EVP
     b = BIO_new_file(key, "rb");
     *k = b ? d2i_PKCS8PrivateKey_bio(b, NULL, NULL, (void *)pwd) : NULL;
     BIO_free(b);
-    return *x && *k;
+    return *x && *k && X509_check_private_key(*x, *k);
 }
 
 /* SAT's certificate numbers: the serial number's bytes are its ASCII digits. */
@@ -603,7 +604,7 @@ int VirtualXML_ProcesaDocumentoW(doc *p, S csd, S key, S keypwd, S outfile)
     EVP_PKEY *pkey;
     int rc = 0;
     if (!load(c, k, pwd, &cert, &pkey)) {
-        rc = fail(p, 1, "Error en el CSD", "No se pudo leer el certificado o la llave privada, o la contraseña es incorrecta");
+        rc = fail(p, 1, "Error en el CSD", "No se pudo leer el certificado o la llave privada, la contraseña es incorrecta o la llave no es la del certificado");
         goto done;
     }
     set(p->root, "NoCertificado", cert_number(cert));
@@ -626,7 +627,7 @@ int VirtualXML_ProcesaDocumentoW(doc *p, S csd, S key, S keypwd, S outfile)
         int written = o && fwrite(xml, 1, len, o) == len;
         if (o && fclose(o)) written = 0;
         if (!written) {
-            remove(out);
+            if (o) remove(out);
             rc = fail(p, 4, "Error al escribir", "No se pudo escribir el archivo de salida");
         } else {
             p->val[1] = utf16(xml);
@@ -746,7 +747,7 @@ int VirtualXML_CancelaCFDIW(S usuario, S rfcEmisor, S rfcReceptor, S Total, S uu
     X509 *cert;
     EVP_PKEY *key;
     int code = load(c, k, pwd, &cert, &key) ? consult(rfcEmisor, rfcReceptor, Total, u, 1, &estado) : -3;
-    code = report("CancelaCFDI", usuario, u, code, estado, *estado ? message[code + 3] : "Error en el proceso: no se pudo leer el certificado o la llave privada, o la contraseña es incorrecta", outResult, outLog);
+    code = report("CancelaCFDI", usuario, u, code, estado, *estado ? message[code + 3] : "Error en el proceso: no se pudo leer el certificado o la llave privada, la contraseña es incorrecta o la llave no es la del certificado", outResult, outLog);
     X509_free(cert);
     EVP_PKEY_free(key);
     free(c); free(k); free(pwd); free(u);

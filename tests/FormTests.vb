@@ -142,6 +142,10 @@ Public Class FormTests
         System.IO.File.Delete("CSD_KIJ0906199R1.cer")
         Assert.Equal({"Error en el CSD"}, Click("btnGeneraCFDI33"))
         Assert.False(System.IO.File.Exists("ejemplo33.xml"))
+        ' A certificate that is not the key's own cannot carry its seal.
+        System.IO.File.Copy("pac.cer", "CSD_KIJ0906199R1.cer")
+        Assert.Equal({"Error en el CSD"}, Click("btnGeneraCFDI33"))
+        Assert.False(System.IO.File.Exists("ejemplo33.xml"))
     End Sub
 
     <Fact>
