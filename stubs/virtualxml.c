@@ -561,7 +561,7 @@ static int stamp(doc *p, const char *sello)
     if (!load(pac_path(path, "pac.cer"), pac_path(key_path, "pac.key"), PAC_PASSWORD, &cert, &key)) {
         X509_free(cert);
         EVP_PKEY_free(key);
-        return fail(p, 3, "Error de timbrado", "El servicio de timbrado no pudo leer su certificado o su llave");
+        return fail(p, 3, "Error de timbrado", "El servicio de timbrado no pudo leer su certificado o su llave, o no son pareja");
     }
     unsigned char r[16];
     RAND_bytes(r, 16);
